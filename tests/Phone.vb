@@ -9,6 +9,9 @@ Imports System.Runtime.ExceptionServices
 ''' </summary>
 Friend Module Phone
 
+    ' expecting: a step waits for a dialog now; unexpected: RunMain's guard closed one.
+    Private expecting, unexpected As Boolean
+
     ''' <summary>
     ''' Points PHONE_DIR at a new empty folder and returns it.
     ''' </summary>
@@ -30,7 +33,6 @@ Friend Module Phone
     ''' </summary>
     Public Sub RunMain(ByVal script As Action(Of Form))
         Dim failure As ExceptionDispatchInfo = Nothing
-        Dim start As New Timer With {.Interval = 50}
         ' A dialog that no step waits for is closed, so that the test fails instead of hanging.
         Dim guard As New Timer With {.Interval = 500}
         AddHandler guard.Tick,
@@ -42,6 +44,7 @@ Friend Module Phone
             End Sub
         guard.Start()
         unexpected = False
+        Dim start As New Timer With {.Interval = 50}
         AddHandler start.Tick,
             Sub()
                 start.Stop()
@@ -84,8 +87,6 @@ Friend Module Phone
     ''' Runs the action, closes the modal dialog that it opens and returns it, or Nothing when
     ''' none opened.
     ''' </summary>
-    Private expecting, unexpected As Boolean
-
     Public Function DialogOf(ByVal action As Action) As Form
         Dim dialog As Form = Nothing
         Dim closer As New Timer With {.Interval = 50}

@@ -8,7 +8,7 @@ Friend Module Phone
     End Function
 
     ''' <summary>
-    ''' The trimmed first line of a state file, or Nothing when the file is absent.
+    ''' The trimmed text of a state file, or Nothing when the file is absent.
     ''' </summary>
     Public Function ReadState(ByVal name As String) As String
         If Not IO.File.Exists(File(name)) Then
