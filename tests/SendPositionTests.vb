@@ -72,8 +72,12 @@ Public Class SendPositionTests
                     Assert.Equal("Inserire latitudine e longitudine", MessageOf(Sub() Click(main, "btnSend")))
                     lat.Text = "45N"
                     Assert.Equal("Formato latitudine non corretto. Specificare GG.DDDDD", MessageOf(Sub() Click(main, "btnSend")))
+                    lat.Text = "45.46.421"
+                    Assert.Equal("Formato latitudine non corretto. Specificare GG.DDDDD", MessageOf(Sub() Click(main, "btnSend")))
                     lat.Text = "45.46421"
                     lon.Text = "9.1900E"
+                    Assert.Equal("Formato longitudine non corretto. Specificare GG.DDDDD", MessageOf(Sub() Click(main, "btnSend")))
+                    lon.Text = "9-19003"
                     Assert.Equal("Formato longitudine non corretto. Specificare GG.DDDDD", MessageOf(Sub() Click(main, "btnSend")))
                 End Sub)
         Assert.Equal("", Outbox(phoneDir))

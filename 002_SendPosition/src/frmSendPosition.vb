@@ -80,19 +80,27 @@ Public Class frmSendPosition
         End If
 
         For Each vC In pLat
-            ' Val skips spaces and stops at the first character it cannot parse, so "45 .1"
-            ' becomes 45.1 and "1.2.3" becomes 1.2.
+            ' Val skips spaces, so "45 .1" becomes 45.1; the number itself is checked after the
+            ' loop, because Val would turn "1.2.3" into 1.2 and "-" into 0.
             If "-. 01234567890".IndexOf(vC) < 0 Then
                 MsgBox("Formato latitudine non corretto. Specificare GG.DDDDD")
                 Return False
             End If
         Next
+        If Not Double.TryParse(pLat.Replace(" ", ""), Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, Nothing) Then
+            MsgBox("Formato latitudine non corretto. Specificare GG.DDDDD")
+            Return False
+        End If
         For Each vD In pLong
             If "-. 01234567890".IndexOf(vD) < 0 Then
                 MsgBox("Formato longitudine non corretto. Specificare GG.DDDDD")
                 Return False
             End If
         Next
+        If Not Double.TryParse(pLong.Replace(" ", ""), Globalization.NumberStyles.AllowLeadingSign Or Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, Nothing) Then
+            MsgBox("Formato longitudine non corretto. Specificare GG.DDDDD")
+            Return False
+        End If
         ' Setting these raises TextChanged, which rebuilds pSMS from the normalized values before
         ' the send.
         txtLat.Text = Val(pLat).ToString
