@@ -149,15 +149,15 @@ Public Class SMS2003
                 Return retValue
             End If
 
-            ' The destination buffer is a 4-byte address type followed by the number in UTF-16. VB
-            ' array bounds are upper indices, so the array gets one extra byte. For "3331234567"
-            ' that is 4 + 20 + 1 = 25 bytes, and the last byte stays zero.
+            ' The destination buffer is the native SMS_ADDRESS: a 4-byte address type followed by
+            ' 256 UTF-16 characters, 516 bytes in all. The number is copied to the start of those
+            ' characters, and the zeros after it end it.
             Dim arrTempDestinationAddress As Byte() = BitConverter.GetBytes(CInt(SMS_ADDRESS_TYPE.SMSAT_UNKNOWN))
 
 
             Dim tmpMsgEnc As Byte() = Encoding.Unicode.GetBytes(sPhoneNumber)
 
-            Dim arrDestinationAddress As Byte() = New Byte(arrTempDestinationAddress.Length + tmpMsgEnc.Length) {}
+            Dim arrDestinationAddress As Byte() = New Byte(arrTempDestinationAddress.Length + 2 * 256 - 1) {}
 
             Array.Copy(arrTempDestinationAddress, 0, arrDestinationAddress, 0, arrTempDestinationAddress.Length)
             Array.Copy(tmpMsgEnc, 0, arrDestinationAddress, arrTempDestinationAddress.Length, tmpMsgEnc.Length)
