@@ -188,11 +188,14 @@ Public Class SMS2003
             Return False
         Finally
             ' This runs on every exit after SmsOpen, including early returns. The handle is closed
-            ' only if SmsOpen set it, and close errors are ignored.
+            ' only if SmsOpen set it, the two blocks are freed (FreeHLocal ignores one never
+            ' allocated), and errors are ignored.
             Try
                 If hMessageProvider.ToInt32() <> 0 Then
                     SmsClose(hMessageProvider)
                 End If
+                SmsMarshal.FreeHLocal(iStrMsg)
+                SmsMarshal.FreeHLocal(hMessageData)
             Catch ex As Exception
 
             End Try
