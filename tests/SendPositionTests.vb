@@ -23,8 +23,8 @@ Public Class SendPositionTests
                     Find(Of TextBox)(main, "txtLat").Text = "45.1"
                     Find(Of TextBox)(main, "txtLong").Text = "9.2"
                     Assert.Equal("(1 SMS)", Find(Of Label)(main, "lblChars").Text)
-                    ' "45.1;9.2;" is 9 characters: 151 more make 160, the second SMS.
-                    Find(Of TextBox)(main, "txtDescrizione").Text = New String("x"c, 151)
+                    ' "45.1;9.2;" is 9 characters: 152 more make 161, the second SMS.
+                    Find(Of TextBox)(main, "txtDescrizione").Text = New String("x"c, 152)
                     Assert.Equal("(2 SMS)", Find(Of Label)(main, "lblChars").Text)
                 End Sub)
     End Sub

@@ -17,9 +17,9 @@ Public Class frmSendPosition
         ' turned into dots.
         pSMS = txtLat.Text.Trim.Replace(",", ".") & ";" & txtLong.Text.Trim.Replace(",", ".") & ";" & _
                             txtDescrizione.Text.Trim
-        ' Rounds down then adds one, at 160 characters per SMS: 159 characters give 1 SMS and 160
-        ' give 2.
-        Dim pTerminale As String = "(" & CStr(pSMS.Length \ 160 + 1) & " SMS)"
+        ' Rounds up, at 160 characters per SMS: 160 characters give 1 SMS and 161 give 2. pSMS
+        ' always holds its two semicolons, so it is never empty.
+        Dim pTerminale As String = "(" & CStr((pSMS.Length - 1) \ 160 + 1) & " SMS)"
         lblChars.Text = pTerminale
     End Sub
 
