@@ -60,7 +60,7 @@ void *LocalFree(void *hMem)
     return NULL;
 }
 
-void *LocalReAlloc(void *hMem, long long uBytes, long long fuFlags)
+void *LocalReAlloc(void *hMem, unsigned int uBytes, unsigned int uFlags)
 {
     return realloc(hMem, uBytes);
 }

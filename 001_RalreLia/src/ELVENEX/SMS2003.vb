@@ -245,7 +245,7 @@ Public Class SMS2003
             End Function
 
             <DllImport("coredll.dll", SetLastError:=True)> _
-            Public Shared Function LocalReAlloc(ByVal hMem As IntPtr, ByVal uBytes As Long, ByVal fuFlags As Long) As IntPtr
+            Public Shared Function LocalReAlloc(ByVal hMem As IntPtr, ByVal uBytes As Integer, ByVal fuFlags As Integer) As IntPtr
             End Function
         End Class
 
