@@ -354,6 +354,7 @@ Public Class SMS2003
 
         Private Shared bDone As Boolean = False
         Private Shared hModule As IntPtr = IntPtr.Zero
+        Private Shared t As Thread
 
         Private Class UnmanagedAPI
             <DllImport("mapirule.dll")> _
@@ -402,17 +403,18 @@ Public Class SMS2003
             bDone = False
             UnmanagedAPI.CaptureSMSMessages()
 
-            Dim t As Thread = New Thread(New ThreadStart(AddressOf CheckForData))
+            t = New Thread(New ThreadStart(AddressOf CheckForData))
             t.Start()
         End Sub
         ''' <summary>
-        ''' bDone is set first so the polling loop ends. The 100 ms sleep gives the loop and the DLL
-        ''' time to wind down before the DLL is unregistered and unloaded.
+        ''' bDone is set first so the polling loop ends. The polling thread is joined, so it has left
+        ''' the DLL before the DLL is unregistered and unloaded; when an SMSReceived handler calls
+        ''' this on that thread, the thread is outside the DLL and ends when the handler returns.
         ''' </summary>
         Public Shared Sub [Stop]()
             bDone = True
             UnmanagedAPI.TerminateSMSMessagePassing()
-            Thread.Sleep(100)
+            If t IsNot Thread.CurrentThread Then t.Join()
             UnmanagedAPI.DllUnregisterServer()
             UnmanagedAPI.FreeLibrary(hModule)
             hModule = IntPtr.Zero
