@@ -23,18 +23,18 @@ Public Class WinApi
     End Sub
     Public Shared Function GetHWnd(ByVal ctrl As Form) As IntPtr
         ' Remember the current capture window so it can be restored after the lookup.
-        Dim _hWnd As IntPtr = GetCapture()
+        Dim previousCapture As IntPtr = GetCapture()
 
         ' While the form holds mouse capture, GetCapture returns its native handle.
         ctrl.Capture = True
-        Dim v As IntPtr = GetCapture()
+        Dim hWnd As IntPtr = GetCapture()
         ctrl.Capture = False
 
 
         ' Hand capture back to whichever window held it before, possibly none.
-        SetCapture(_hWnd)
+        SetCapture(previousCapture)
 
-        Return v
+        Return hWnd
     End Function
 
     <Runtime.InteropServices.DllImport("coredll.dll", SetLastError:=False)> _
