@@ -130,14 +130,8 @@ Namespace ELVENEX
 
         End Function
         Public Shared Function GSMCoverage() As Boolean
-            Dim i As Integer
-            If Microsoft.WindowsMobile.Status.SystemState.PhoneRadioOff OrElse _
-                    Microsoft.WindowsMobile.Status.SystemState.PhoneNoService Then
-                i = 0
-            Else
-                i = 1
-            End If
-            Return CBool(i)
+            Return Not (Microsoft.WindowsMobile.Status.SystemState.PhoneRadioOff OrElse _
+                    Microsoft.WindowsMobile.Status.SystemState.PhoneNoService)
 
         End Function
 

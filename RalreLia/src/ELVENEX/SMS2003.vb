@@ -207,14 +207,8 @@ Public Class SMS2003
     ''' Returns False when the phone radio is off or there is no service, and True otherwise.
     ''' </summary>
     Public Shared Function GSMCoverage() As Boolean
-        Dim i As Integer
-        If Microsoft.WindowsMobile.Status.SystemState.PhoneRadioOff OrElse _
-                Microsoft.WindowsMobile.Status.SystemState.PhoneNoService Then
-            i = 0
-        Else
-            i = 1
-        End If
-        Return CBool(i)
+        Return Not (Microsoft.WindowsMobile.Status.SystemState.PhoneRadioOff OrElse _
+                Microsoft.WindowsMobile.Status.SystemState.PhoneNoService)
 
     End Function
 
