@@ -59,13 +59,13 @@ Namespace ELVENEX
             If msg Is Nothing Then
                 ' This should never happen.
             Else
-                Dim msgLines As String
+                Dim senderNumber As String
                 ' Process the newly arrived SMS message.
                 Try
-                    msgLines = ParseNumber(msg.From.Address)
+                    senderNumber = ParseNumber(msg.From.Address)
                     ' Exceptions from parsing or from subscribers are swallowed, so one bad
                     ' message does not stop interception.
-                    RaiseEvent SMSReceived(msgLines, msg.Body, msg.Received)
+                    RaiseEvent SMSReceived(senderNumber, msg.Body, msg.Received)
                 Catch ex As Exception
 
                 End Try
