@@ -101,13 +101,12 @@ Public Class SMS2003
     Private Shared Function SmsClose(ByVal smshHandle As IntPtr) As IntPtr
     End Function
     Public Shared Function SendMessage(ByVal sPhoneNumber As String, ByVal sMessage As String) As Boolean
-        Dim objMessage As IntPtr = IntPtr.Zero
-        Dim retValue As Boolean
+        Dim openResult As IntPtr = IntPtr.Zero
         Dim hMessageProvider As IntPtr = IntPtr.Zero
         Dim hMessageData As IntPtr = IntPtr.Zero
 
-        Dim iStrMsg As IntPtr
-        Dim sms_Handle As IntPtr = IntPtr.Zero
+        Dim hDestinationAddress As IntPtr
+        Dim sendResult As IntPtr = IntPtr.Zero
 
 
         ' Twelve bytes, indices 0 to 11. This length must match the 12 passed as the provider data
@@ -143,43 +142,42 @@ Public Class SMS2003
 
             ' SmsOpen returns zero on success and fills hMessageProvider through ByRef. Any other
             ' result is treated as failure.
-            objMessage = SmsOpen(SMS_MSGTYPE_TEXT, CInt(SMS_MODE_SEND), hMessageProvider, IntPtr.Zero)
-            If objMessage.ToInt32 <> 0 Then
-                retValue = False
-                Return retValue
+            openResult = SmsOpen(SMS_MSGTYPE_TEXT, CInt(SMS_MODE_SEND), hMessageProvider, IntPtr.Zero)
+            If openResult.ToInt32 <> 0 Then
+                Return False
             End If
 
             ' The destination buffer is the native SMS_ADDRESS: a 4-byte address type followed by
             ' 256 UTF-16 characters, 516 bytes in all. The number is copied to the start of those
             ' characters, and the zeros after it end it.
-            Dim arrTempDestinationAddress As Byte() = BitConverter.GetBytes(CInt(SMS_ADDRESS_TYPE.SMSAT_UNKNOWN))
+            Dim arrAddressType As Byte() = BitConverter.GetBytes(CInt(SMS_ADDRESS_TYPE.SMSAT_UNKNOWN))
 
 
-            Dim tmpMsgEnc As Byte() = Encoding.Unicode.GetBytes(sPhoneNumber)
+            Dim arrPhoneNumber As Byte() = Encoding.Unicode.GetBytes(sPhoneNumber)
 
-            Dim arrDestinationAddress As Byte() = New Byte(arrTempDestinationAddress.Length + 2 * 256 - 1) {}
+            Dim arrDestinationAddress As Byte() = New Byte(arrAddressType.Length + 2 * 256 - 1) {}
 
-            Array.Copy(arrTempDestinationAddress, 0, arrDestinationAddress, 0, arrTempDestinationAddress.Length)
-            Array.Copy(tmpMsgEnc, 0, arrDestinationAddress, arrTempDestinationAddress.Length, tmpMsgEnc.Length)
+            Array.Copy(arrAddressType, 0, arrDestinationAddress, 0, arrAddressType.Length)
+            Array.Copy(arrPhoneNumber, 0, arrDestinationAddress, arrAddressType.Length, arrPhoneNumber.Length)
             ' AllocHLocal uses LPTR, which has the same value as LMEM_ZEROINIT, so the block
             ' starts zeroed.
-            iStrMsg = SmsMarshal.AllocHLocal(arrDestinationAddress.Length)
-            System.Runtime.InteropServices.Marshal.Copy(arrDestinationAddress, 0, iStrMsg, arrDestinationAddress.Length)
+            hDestinationAddress = SmsMarshal.AllocHLocal(arrDestinationAddress.Length)
+            System.Runtime.InteropServices.Marshal.Copy(arrDestinationAddress, 0, hDestinationAddress, arrDestinationAddress.Length)
 
             ' The body is UTF-16 without a terminator, and its size is given in bytes. For
             ' example, "Ciao" is 8 bytes.
-            Dim tmpStr As Byte() = Encoding.Unicode.GetBytes(sMessage)
+            Dim arrMessage As Byte() = Encoding.Unicode.GetBytes(sMessage)
 
-            hMessageData = SmsMarshal.AllocHLocal(tmpStr.Length)
-            System.Runtime.InteropServices.Marshal.Copy(tmpStr, 0, hMessageData, tmpStr.Length)
+            hMessageData = SmsMarshal.AllocHLocal(arrMessage.Length)
+            System.Runtime.InteropServices.Marshal.Copy(arrMessage, 0, hMessageData, arrMessage.Length)
 
             ' The SMSC address, validity period and message ID are passed as 0, which means no
             ' pointer. A zero result is read as a successful send.
-            sms_Handle = SmsSendMessage(hMessageProvider, 0, iStrMsg, _
-                0, hMessageData, tmpStr.Length, pProviderData, _
+            sendResult = SmsSendMessage(hMessageProvider, 0, hDestinationAddress, _
+                0, hMessageData, arrMessage.Length, pProviderData, _
                  12, CInt(SMS_DATA_ENCODING.SMSDE_OPTIMAL), CInt(SMS2003.SMS_OPTION_DELIVERY_NONE), 0)
 
-            If sms_Handle = IntPtr.Zero Then
+            If sendResult = IntPtr.Zero Then
                 Return True
             Else
                 Return False
@@ -194,7 +192,7 @@ Public Class SMS2003
                 If hMessageProvider.ToInt32() <> 0 Then
                     SmsClose(hMessageProvider)
                 End If
-                SmsMarshal.FreeHLocal(iStrMsg)
+                SmsMarshal.FreeHLocal(hDestinationAddress)
                 SmsMarshal.FreeHLocal(hMessageData)
             Catch ex As Exception
 
