@@ -109,8 +109,8 @@ Public Class SMS2003
         Dim sendResult As IntPtr = IntPtr.Zero
 
 
-        ' Twelve bytes, indices 0 to 11. This length must match the 12 passed as the provider data
-        ' size to SmsSendMessage.
+        ' Twelve bytes, indices 0 to 11. Its length is passed as the provider data size to
+        ' SmsSendMessage.
         Dim pProviderData(11) As Byte
 
         pProviderData(0) = &H0
@@ -175,7 +175,7 @@ Public Class SMS2003
             ' pointer. A zero result is read as a successful send.
             sendResult = SmsSendMessage(hMessageProvider, 0, hDestinationAddress, _
                 0, hMessageData, arrMessage.Length, pProviderData, _
-                 12, CInt(SMS_DATA_ENCODING.SMSDE_OPTIMAL), CInt(SMS2003.SMS_OPTION_DELIVERY_NONE), 0)
+                 pProviderData.Length, CInt(SMS_DATA_ENCODING.SMSDE_OPTIMAL), CInt(SMS2003.SMS_OPTION_DELIVERY_NONE), 0)
 
             If sendResult = IntPtr.Zero Then
                 Return True
