@@ -346,7 +346,7 @@ Public Class SMS2003
 
         Private Shared bDone As Boolean = False
         Private Shared hModule As IntPtr = IntPtr.Zero
-        Private Shared t As Thread
+        Private Shared pollingThread As Thread
 
         Private Class UnmanagedAPI
             <DllImport("mapirule.dll")> _
@@ -395,8 +395,8 @@ Public Class SMS2003
             bDone = False
             UnmanagedAPI.CaptureSMSMessages()
 
-            t = New Thread(New ThreadStart(AddressOf CheckForData))
-            t.Start()
+            pollingThread = New Thread(New ThreadStart(AddressOf CheckForData))
+            pollingThread.Start()
         End Sub
         ''' <summary>
         ''' bDone is set first so the polling loop ends. The polling thread is joined, so it has left
@@ -406,7 +406,7 @@ Public Class SMS2003
         Public Shared Sub [Stop]()
             bDone = True
             UnmanagedAPI.TerminateSMSMessagePassing()
-            If t IsNot Thread.CurrentThread Then t.Join()
+            If pollingThread IsNot Thread.CurrentThread Then pollingThread.Join()
             UnmanagedAPI.DllUnregisterServer()
             UnmanagedAPI.FreeLibrary(hModule)
             hModule = IntPtr.Zero
