@@ -19,8 +19,7 @@ Public Class frmSendPosition
                             txtDescrizione.Text.Trim
         ' Rounds up, at 160 characters per SMS: 160 characters give 1 SMS and 161 give 2. pSMS
         ' always holds its two semicolons, so it is never empty.
-        Dim pTerminale As String = "(" & CStr((pSMS.Length - 1) \ 160 + 1) & " SMS)"
-        lblChars.Text = pTerminale
+        lblChars.Text = "(" & CStr((pSMS.Length - 1) \ 160 + 1) & " SMS)"
     End Sub
 
     Private Sub btnGPS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGPS.Click
@@ -56,7 +55,7 @@ Public Class frmSendPosition
 
         Dim pWait As WaitCursor = New WaitCursor
 
-        If ( RalreLia.ELVENEX.SMS.SendMessage(Me.txtNumero.Text, Me.pSMS) ) = True Then
+        If RalreLia.ELVENEX.SMS.SendMessage(Me.txtNumero.Text, Me.pSMS) Then
             ' The cursor is restored before each message box so the dialog does not show a wait
             ' cursor.
             pWait.Dispose()
