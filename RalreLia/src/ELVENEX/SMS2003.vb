@@ -294,20 +294,20 @@ Public Class SMS2003
                 Return IntPtr.Zero
             End If
 
-            Dim hglobal As IntPtr
+            Dim hlocal As IntPtr
             Dim charLen As Integer
             Dim length As Integer
 
             length = s.Length
             charLen = 2 * (1 + length)
 
-            hglobal = AllocHLocal(charLen)
+            hlocal = AllocHLocal(charLen)
 
-            If hglobal.ToInt32 = 0 Then
+            If hlocal.ToInt32 = 0 Then
                 Throw New OutOfMemoryException()
             End If
-            Marshal.Copy(s.ToCharArray(), 0, hglobal, s.Length)
-            Return hglobal
+            Marshal.Copy(s.ToCharArray(), 0, hlocal, s.Length)
+            Return hlocal
 
         End Function
 
@@ -316,19 +316,19 @@ Public Class SMS2003
             If s = 0 Then
                 Return IntPtr.Zero
             End If
-            Dim hglobal As IntPtr
+            Dim hlocal As IntPtr
             Dim charLen As Integer
             Dim length As Integer
 
             length = Marshal.SizeOf(CObj(s))
             charLen = 2 * (1 + length)
 
-            hglobal = AllocHLocal(charLen)
+            hlocal = AllocHLocal(charLen)
 
-            If hglobal.ToInt32 = 0 Then
+            If hlocal.ToInt32 = 0 Then
                 Throw New OutOfMemoryException()
             End If
-            Return hglobal
+            Return hlocal
         End Function
 
     End Class
